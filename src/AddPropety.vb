@@ -44,6 +44,7 @@ Imports System.Runtime.InteropServices
                 End If
             Next
         Next
+        TestProperties = (nSum = Products.Length)
     End Function
 End Class
 <ComVisible(False)> Public Class clsChangeProperties

@@ -72,4 +72,13 @@ Public Class AddPropertiesServerTests
         Assert.Equal("", Value("SingleMaterial"))
         Assert.Equal("12.3т", Value("UserMass"))
     End Sub
+
+    <Fact>
+    Public Sub TestPropertiesTellsWhetherAllEightAreThere()
+        Dim Ressurect As New clsRessurectProperties
+        SetValue("UserMass", "")
+        Assert.False(Ressurect.TestProperties())
+        Ressurect.ResurrectPropereties()
+        Assert.True(Ressurect.TestProperties())
+    End Sub
 End Class
