@@ -396,7 +396,7 @@ Public Class AddPropertiesServer
             oDrawingDoc = _inventorApplication.ActiveDocument
             If oDrawingDoc.Sheets.Item(1).DrawingViews.Count <> 0 Then
                 BaseViewScale = oDrawingDoc.Sheets.Item(1).DrawingViews.Item(1).Scale
-                If ChangeProp.OrderChange(BaseViewScale) = True Then oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value = ChangeProp.CorrectScale(BaseViewScale)
+                If ChangeProp.OrderChange(oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value) = True Then oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value = ChangeProp.CorrectScale(BaseViewScale)
                 ChangeProp.UpdateUserProperties()
                 oDrawingDoc.Update()
             End If
