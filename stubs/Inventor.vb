@@ -44,7 +44,7 @@ Namespace Inventor
     ''' <summary>The models the host holds, by full file name.</summary>
     Public Class Documents
         Public ReadOnly Files As New Dictionary(Of String, Document)
-        Public Function Open(ByVal FullFileName As String, Optional ByVal OpenVisible As Boolean = True) As Document
+        Public Function Open(ByVal FullFileName As String, ByVal OpenVisible As Boolean) As Document
             Return Files(FullFileName)
         End Function
     End Class
