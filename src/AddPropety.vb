@@ -416,7 +416,7 @@ Public Class AddPropertiesServer
             ElseIf oDrawingDoc.Sheets.Item(1).DrawingViews.Item(1).Name <> NameBaseView Then
                 ChangeProp.UpdateUserProperties()
                 BaseViewScale = oDrawingDoc.Sheets.Item(1).DrawingViews.Item(1).Scale
-                oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value = ChangeProp.CorrectScale(BaseViewScale)
+                If ChangeProp.OrderChange(oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value) = True Then oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value = ChangeProp.CorrectScale(BaseViewScale)
                 NameBaseView = ""
                 oDrawingDoc.Update()
             End If

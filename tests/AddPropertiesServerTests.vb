@@ -247,6 +247,7 @@ Public Class AddPropertiesServerTests
         AddView(Part("A", 5), 0.5)
         Open()
         Terminate("DrawingBaseViewCmd")
+        Terminate("AppDeleteCmd")
         Assert.Equal({Mass, Material, Scale}, {Value("UserMass"), Value("SingleMaterial"), Value("UserScale")})
     End Sub
 End Class
