@@ -138,7 +138,7 @@ End Class
             Loop
             Dim nSimvol As Integer
             i = RollingMaterial + 1
-            Do While i < Len(Material)
+            Do While i <= Len(Material)
                 If Mid(Material, i, 1) = "|" Or Mid(Material, i, 1) = "\" Then
                     nSimvol = i
                     i = Len(Material)

@@ -224,6 +224,7 @@ Public Class AddPropertiesServerTests
     <Theory>
     <InlineData("Ab\Cd|Efg", "Ab", "Cd", "Efg", "____", "")>
     <InlineData("Abc|Cde|Ef", "Abc", "Cde", "Ef", "____", "")>
+    <InlineData("Ab|Cd|", "Ab", "Cd", "", "___", "")>
     <InlineData("A|B|C|D", "", "", "", "", "A|B|C|D")>
     Public Sub AMaterialWithTwoSeparatorsIsSplit(ByVal Material As String, ByVal Rolling As String, ByVal UpLine As String,
                                                  ByVal DownLine As String, ByVal Line As String, ByVal Whole As String)
