@@ -404,8 +404,10 @@ Public Class AddPropertiesServer
         If CommandName = "DrawingViewEditCtxCmd" Then
             oDrawingDoc = _inventorApplication.ActiveDocument
             ' After a view edit only the scale is refreshed.
-            If ChangeProp.OrderChange(oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value) = True Then oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value = ChangeProp.CorrectScale(oDrawingDoc.Sheets.Item(1).DrawingViews.Item(1).Scale)
-            oDrawingDoc.Update()
+            If oDrawingDoc.Sheets.Item(1).DrawingViews.Count <> 0 Then
+                If ChangeProp.OrderChange(oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value) = True Then oDrawingDoc.PropertySets.Item(4).Item("UserScale").Value = ChangeProp.CorrectScale(oDrawingDoc.Sheets.Item(1).DrawingViews.Item(1).Scale)
+                oDrawingDoc.Update()
+            End If
         End If
         If CommandName = "AppDeleteCmd" Then
             oDrawingDoc = _inventorApplication.ActiveDocument

@@ -185,6 +185,9 @@ Public Class AddPropertiesServerTests
         Terminate("DrawingViewEditCtxCmd")
         Assert.Equal("2:1", Value("UserScale"))
         Assert.Equal("5", Value("UserMass"))
+        Drawing.Sheets(1).DrawingViews.RemoveAt(0)
+        Terminate("DrawingViewEditCtxCmd")
+        Assert.Equal("2:1", Value("UserScale"))
     End Sub
 
     Private Sub DeleteView(ByVal Index As Integer)
