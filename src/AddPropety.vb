@@ -85,12 +85,14 @@ End Class
             oDrawingDoc.PropertySets.Item(4).Item("RollingMaterial").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("MaterialUpLine").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("MaterialDownLine").Value = ""
+            oDrawingDoc.PropertySets.Item(4).Item("MaterialLine").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("SingleMaterial").Value = ""
         Else
             oDrawingDoc.PropertySets.Item(4).Item("UserMass").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("RollingMaterial").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("MaterialUpLine").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("MaterialDownLine").Value = ""
+            oDrawingDoc.PropertySets.Item(4).Item("MaterialLine").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("SingleMaterial").Value = ""
         End If
 
