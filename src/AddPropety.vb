@@ -9,21 +9,21 @@ Imports System.Runtime.InteropServices
         ' oApp at the end.
         oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
         Dim oDrawingDoc As DrawingDocument = oApp.ActiveDocument
-        Dim [Variant] As Boolean
+        Dim bFound As Boolean
         Dim oProperty As Inventor.Property
 
-        Dim Products() As String = {"FirstSheet", "MaterialDownLine", "MaterialLine", "MaterialUpLine", _
+        Dim PropertyNames() As String = {"FirstSheet", "MaterialDownLine", "MaterialLine", "MaterialUpLine", _
         "RollingMaterial", "SingleMaterial", "UserMass", "UserScale"}
-        For Each strProduct As Object In Products
-            [Variant] = False
+        For Each strName As Object In PropertyNames
+            bFound = False
             ' Item(4) is the property set that every member here reads by index. Missing names are
             ' added with an empty value so the lookups by name elsewhere find them.
             For Each oProperty In oDrawingDoc.PropertySets.Item(4)
-                If oProperty.Name = strProduct Then
-                    [Variant] = True
+                If oProperty.Name = strName Then
+                    bFound = True
                 End If
             Next
-            If [Variant] = False Then oDrawingDoc.PropertySets.Item(4).Add("", strProduct)
+            If bFound = False Then oDrawingDoc.PropertySets.Item(4).Add("", strName)
         Next
 
         oApp = Nothing
@@ -34,17 +34,17 @@ Imports System.Runtime.InteropServices
         TestProperties = False
         Dim oProperty As Inventor.Property
         Dim nSum As Integer
-        Dim Products() As String = {"FirstSheet", "MaterialDownLine", "MaterialLine", "MaterialUpLine", _
+        Dim PropertyNames() As String = {"FirstSheet", "MaterialDownLine", "MaterialLine", "MaterialUpLine", _
         "RollingMaterial", "SingleMaterial", "UserMass", "UserScale"}
         nSum = 0
-        For Each strProduct As Object In Products
+        For Each strName As Object In PropertyNames
             For Each oProperty In oDrawingDoc.PropertySets.Item(4)
-                If oProperty.Name = strProduct Then
+                If oProperty.Name = strName Then
                     nSum = nSum + 1
                 End If
             Next
         Next
-        TestProperties = (nSum = Products.Length)
+        TestProperties = (nSum = PropertyNames.Length)
     End Function
 End Class
 <ComVisible(False)> Public Class clsChangeProperties
