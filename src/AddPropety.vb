@@ -123,7 +123,7 @@ End Class
             oDrawingDoc.PropertySets.Item(4).Item("MaterialLine").Value = ""
             oDrawingDoc.PropertySets.Item(4).Item("SingleMaterial").Value = Material
         Else
-            Dim RollingMaterial As Integer
+            Dim nFirstSimvol As Integer
             Dim MaterialDownLine As String
             Dim MaterialUpLine As String
             Dim MaterialLine As String
@@ -133,13 +133,13 @@ End Class
             ' Setting i to Len(Material) ends the loop right after the first separator is found.
             Do While i < Len(Material)
                 If Mid(Material, i, 1) = "|" Or Mid(Material, i, 1) = "\" Then
-                    RollingMaterial = i
+                    nFirstSimvol = i
                     i = Len(Material)
                 End If
                 i = i + 1
             Loop
             Dim nSimvol As Integer
-            i = RollingMaterial + 1
+            i = nFirstSimvol + 1
             Do While i <= Len(Material)
                 If Mid(Material, i, 1) = "|" Or Mid(Material, i, 1) = "\" Then
                     nSimvol = i
@@ -150,10 +150,10 @@ End Class
             ' With exactly two separators, "Ab|Cd|Efg" has them at positions 3 and 6. That gives
             ' RollingMaterial "Ab", MaterialUpLine "Cd" (length 6-3-1=2) and MaterialDownLine
             ' "Efg" (length 9-6=3).
-            MaterialUpLine = Mid(Material, RollingMaterial + 1, nSimvol - RollingMaterial - 1)
+            MaterialUpLine = Mid(Material, nFirstSimvol + 1, nSimvol - nFirstSimvol - 1)
             MaterialDownLine = Mid(Material, nSimvol + 1, Len(Material) - nSimvol)
             oDrawingDoc.PropertySets.Item(4).Item("SingleMaterial").Value = ""
-            oDrawingDoc.PropertySets.Item(4).Item("RollingMaterial").Value = Mid(Material, 1, RollingMaterial - 1)
+            oDrawingDoc.PropertySets.Item(4).Item("RollingMaterial").Value = Mid(Material, 1, nFirstSimvol - 1)
             oDrawingDoc.PropertySets.Item(4).Item("MaterialUpLine").Value = MaterialUpLine
             oDrawingDoc.PropertySets.Item(4).Item("MaterialDownLine").Value = MaterialDownLine
             ' MaterialLine gets one underscore more than the longer of the two lines. When the
