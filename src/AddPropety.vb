@@ -229,10 +229,10 @@ End Class
     ''' Callers then leave the property as the user typed it. Any other value, including an empty
     ''' one, lets the property be overwritten.
     ''' </summary>
-    Public Function OrderChange(ByVal oProperty As Object) As Boolean
+    Public Function OrderChange(ByVal PropertyValue As Object) As Boolean
         OrderChange = True
-        oProperty = Trim(LCase(oProperty))
-        If oProperty = "_" Or (oProperty = "-") Or oProperty = "__" Or Left(oProperty, 3) = "см." Then OrderChange = False
+        PropertyValue = Trim(LCase(PropertyValue))
+        If PropertyValue = "_" Or (PropertyValue = "-") Or PropertyValue = "__" Or Left(PropertyValue, 3) = "см." Then OrderChange = False
     End Function
     Public Sub UpdateNumberFirstSheet()
         oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
