@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
     Public Sub ResurrectPropereties()
         ' Attaches to the running Inventor instance. Each public entry does this itself and clears
         ' oApp at the end.
-        oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
+        oApp = GetObject(, "Inventor.Application")
         Dim oDrawingDoc As DrawingDocument = oApp.ActiveDocument
         Dim bFound As Boolean
         Dim oProperty As Inventor.Property
@@ -29,7 +29,7 @@ Imports System.Runtime.InteropServices
         oApp = Nothing
     End Sub
     Public Function TestProperties() As Boolean
-        oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
+        oApp = GetObject(, "Inventor.Application")
         Dim oDrawingDoc As DrawingDocument = oApp.ActiveDocument
         TestProperties = False
         Dim oProperty As Inventor.Property
@@ -56,7 +56,7 @@ End Class
     Private i As Integer
 
     Public Sub UpdateUserProperties()
-        oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
+        oApp = GetObject(, "Inventor.Application")
         oDrawingDoc = oApp.ActiveDocument
 
         Dim oViewDoc As Document
@@ -99,7 +99,7 @@ End Class
         oApp = Nothing
     End Sub
     Public Sub DeleteProperties()
-        oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
+        oApp = GetObject(, "Inventor.Application")
         oDrawingDoc = oApp.ActiveDocument
         oDrawingDoc.PropertySets.Item(4).Item("UserMass").Value = ""
         oDrawingDoc.PropertySets.Item(4).Item("RollingMaterial").Value = ""
@@ -232,10 +232,10 @@ End Class
     Public Function OrderChange(ByVal PropertyValue As Object) As Boolean
         OrderChange = True
         PropertyValue = Trim(LCase(PropertyValue))
-        If PropertyValue = "_" Or (PropertyValue = "-") Or PropertyValue = "__" Or Left(PropertyValue, 3) = "см." Then OrderChange = False
+        If PropertyValue = "_" Or PropertyValue = "-" Or PropertyValue = "__" Or Left(PropertyValue, 3) = "см." Then OrderChange = False
     End Function
     Public Sub UpdateNumberFirstSheet()
-        oApp = CType(GetObject(, "Inventor.Application"), Inventor.Application)
+        oApp = GetObject(, "Inventor.Application")
         oDrawingDoc = oApp.ActiveDocument
         Dim nSheetCounts As Integer = 0
         Dim oSheet As Sheet
